@@ -1,4 +1,5 @@
 Option Compare Text
+Imports RMS_WINMOR.Scheduler
 
 Public Class ChannelsReport
     Private thrReport As System.Threading.Thread

@@ -284,6 +284,8 @@ Partial Public Class Main
 
         objINIFile = New INIFile(strExecutionDirectory & "RMS WINMOR.ini")
 
+        GetGridSquares()
+
         strProductName = Application.ProductName
         strProductVersion = Application.ProductVersion
 
@@ -1214,9 +1216,9 @@ Partial Public Class Main
                     ShowRangeBearing(strUserGridSquare)
 
                 Case "D"
-                    ' "-----" always means no CMS. Otherwise the label depends on whether RMS
+                    ' "-----" or "No" means no CMS. Otherwise the label depends on whether RMS
                     ' Relay is configured and whether it or a CMS is in use.
-                    If strEvent.Substring(2) = "-----" Then
+                    If strEvent.Substring(2) = "-----" Or strEvent.Substring(2) = "No" Then
                         lblCMSSiteUsed.Text = "No CMS"
                     ElseIf Not SELSALORServers.UseRMSRelay Then
                         lblCMSSiteUsed.Text = "CMS " & strEvent.Substring(2)

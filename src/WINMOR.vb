@@ -748,7 +748,7 @@ Public Class WINMOR
         If Not blnIsRegistered Then
             Dim strKey As String
             strKey = GenerateWinmorKey(MyCallsign)                         'Get the key
-            If TNCCommand("SaveRegistration " & strKey) Then Return False           'Store it on this installation
+            If Not TNCCommand("SaveRegistration " & strKey) Then Return False           'Store it on this installation
         End If
 
         If Not TNCCommand("Capture " & CaptureDevice) Then Return False
