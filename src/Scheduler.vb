@@ -15,10 +15,10 @@ Public Class Scheduler
 
     Public Shared Intervals(6) As Interval
 
-    Private txtHertz(6) As TextBox
-    Private cmbMode(6) As ComboBox
-    Private nudStartHour(6) As NumericUpDown
-    Private nudStopHour(6) As NumericUpDown
+    Friend txtHertz(6) As TextBox
+    Friend cmbMode(6) As ComboBox
+    Friend nudStartHour(6) As NumericUpDown
+    Friend nudStopHour(6) As NumericUpDown
     Friend WithEvents btnUpdate As New Button With {.Text = "Update", .AutoSize = True}
     Friend WithEvents btnRadio As New Button With {.Text = "Radio...", .AutoSize = True}
 
@@ -107,7 +107,7 @@ Public Class Scheduler
     End Sub
 
     Private Sub Scheduler_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason <> CloseReason.UserClosing Then Exit Sub
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Hide()
         blnDialogOpen = False

@@ -151,14 +151,14 @@ Namespace nsoftware.IPWorks
                     If EOL = "" Then
                         Dim bytChunk(intRead - 1) As Byte
                         Array.Copy(bytBuffer, bytChunk, intRead)
-                        RaiseEvent OnDataIn(Me, New IpportDataInEventArgs With {.TextB = bytChunk})
+                        RaiseDataIn(bytChunk)
                     Else
                         Dim bytEOL As Byte() = Latin1.GetBytes(EOL)
                         For intIndex As Integer = 0 To intRead - 1
                             lstLine.Add(bytBuffer(intIndex))
                             If EndsWith(lstLine, bytEOL) Then
                                 lstLine.RemoveRange(lstLine.Count - bytEOL.Length, bytEOL.Length)
-                                RaiseEvent OnDataIn(Me, New IpportDataInEventArgs With {.TextB = lstLine.ToArray})
+                                RaiseDataIn(lstLine.ToArray)
                                 lstLine.Clear()
                             End If
                         Next
@@ -170,6 +170,14 @@ Namespace nsoftware.IPWorks
                 Disconnect()
                 If Not blnDisposed Then RaiseEvent OnDisconnected(Me, New IpportDisconnectedEventArgs With {.StatusCode = 0, .Description = "Closed"})
             End If
+        End Sub
+
+        'A fault in a handler is the caller's own; the connection goes on
+        Private Sub RaiseDataIn(bytData As Byte())
+            Try
+                RaiseEvent OnDataIn(Me, New IpportDataInEventArgs With {.TextB = bytData})
+            Catch
+            End Try
         End Sub
 
         Private Shared Function EndsWith(lstData As List(Of Byte), bytEnd As Byte()) As Boolean
