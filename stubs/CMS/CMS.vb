@@ -124,6 +124,8 @@ Module CMS
                 lstOffered = Offer(objStream)
             ElseIf strLine.StartsWith("FS ") Then
                 Dim strAnswers As String = strLine.Substring(3).Trim
+                'The program turns to binary just after it relays the answer; a network would take longer than this
+                Thread.Sleep(300)
                 For intIndex As Integer = 0 To lstOffered.Count - 1
                     If intIndex < strAnswers.Length AndAlso (strAnswers(intIndex) = "Y"c Or strAnswers(intIndex) = "+"c) Then
                         SendMessage(objStream, lstOffered(intIndex))

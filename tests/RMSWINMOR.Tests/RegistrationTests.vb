@@ -1,0 +1,89 @@
+Public Class RegistrationTests
+
+    <Fact>
+    Public Sub OkStoresTheRegistrationWhichIsReadBack()
+        Dim strFolder As String = NewProgramFolder()
+        Dim dlgRegistration As New Registration
+        dlgRegistration.Show()
+        Assert.Equal("K1ABC", dlgRegistration.txtBaseCallsign.Text)
+        dlgRegistration.txtBaseCallsign.Text = "w2abc"
+        dlgRegistration.txtPassword.Text = "newpass"
+        dlgRegistration.txtKeycode.Text = "9999"
+        dlgRegistration.txtSiteGridSquare.Text = "FN31PR"
+        dlgRegistration.btnOK.PerformClick()
+
+        strBaseCallsign = ""
+        strSiteGridSquare = ""
+        objINIFile = New INIFile(strFolder & "RMS WINMOR.ini")
+        ApplicationProperties.GetProperties()
+        Assert.Equal({"W2ABC", "newpass", "9999", "FN31PR"}, {strBaseCallsign, strPassword, strKeycode, strSiteGridSquare})
+    End Sub
+
+    <Fact>
+    Public Sub CancelChangesNothing()
+        Dim strFolder As String = NewProgramFolder()
+        Dim dlgRegistration As New Registration
+        dlgRegistration.Show()
+        dlgRegistration.txtBaseCallsign.Text = "W2ABC"
+        dlgRegistration.btnCancel.PerformClick()
+
+        Assert.Equal("K1ABC", strBaseCallsign)
+        Assert.False(File.Exists(strFolder & "RMS WINMOR.ini"))
+    End Sub
+
+End Class
+
+<Collection("CMS")>
+Public Class CMSSearchTests
+
+    Private Function SiteShown(blnUseRMSRelay As Boolean) As String
+        NewProgramFolder()
+        SELSALORServers.UseRMSRelay = blnUseRMSRelay
+        SELSALORServers.RMSRelayAddress = "127.0.0.1"
+        objSELSALORServers = Nothing
+        Dim frmMain As New Main
+        CallPrivate(frmMain, "TestSELSALORSites")
+        Return frmMain.lblCMSSiteUsed.Text
+    End Function
+
+    <Fact>
+    Public Sub FindsTheCMSThroughTheRMSRelaySetting()
+        Assert.Equal("RMS Relay 127.0.0.1", SiteShown(True))
+        objSELSALORServers.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FindsACMSSiteByItsName()
+        Assert.Matches("^CMS site[1-4]\.cms\.example$", SiteShown(False))
+        objSELSALORServers.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NoCMSIsShownAsNoCMS()
+        SELSALORServers.UseRMSRelay = False
+        Dim frmMain As New Main
+        queMainDisplay.Clear()
+        queMainDisplay.Enqueue("D No")
+        CallPrivate(frmMain, "UpdateConnectionLabels")
+        Assert.Equal("No CMS", frmMain.lblCMSSiteUsed.Text)
+    End Sub
+
+    <Fact>
+    Public Sub TheKeycodeCheckIsRefusedThroughTheCMSAndTheRMSRelay()
+        Dim strFolder As String = NewProgramFolder()
+        SELSALORServers.UseRMSRelay = False
+        objSELSALORServers = New SELSALORServers
+        Assert.True(WaitFor(Function() objSELSALORServers.IsCMSAvailable()))
+        Assert.False(VerifyKeycode("K1ABC", "1234"))
+        objSELSALORServers.Close()
+
+        SELSALORServers.UseRMSRelay = True
+        SELSALORServers.RMSRelayAddress = "127.0.0.1"
+        objSELSALORServers = New SELSALORServers
+        Assert.False(VerifyKeycode("K1ABC", "1234"))
+        Assert.Contains("Keycode could not be verified", Events())
+        Assert.Equal("", objINIFile.GetString("Site Properties", "Installation Code", ""))
+        objSELSALORServers.Close()
+    End Sub
+
+End Class
