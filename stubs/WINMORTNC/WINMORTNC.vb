@@ -83,7 +83,11 @@ Module WINMORTNC
                 Case "ROBUST"
                     Continue Do
                 Case "DISCONNECT"
-                    EndStation()
+                    'A graceful disconnect first sends what the data port has queued
+                    StartThread(Sub()
+                                    Thread.Sleep(500)
+                                    EndStation()
+                                End Sub)
                     Continue Do
                 Case "DIRTYDISCONNECT"
                     EndStation()

@@ -32,20 +32,20 @@ Public Class SessionTests
         OpenTNC(8620)
 
         Using objStation As New Station(8620, "K2XYZ")
-            Assert.True(WaitFor(Function() objStation.Received.Contains("CMS>")))
+            Assert.True(WaitFor(Function() objStation.Received.Contains("CMS>")), "step 1: " & Events())
             Assert.Contains(strSignonText & " (FN42AA)", objStation.Received)
             Assert.Contains("Welcome to the test site", objStation.Received)
             Assert.Contains("30 Minutes remaining", objStation.Received)
 
             objStation.Send("[Test-1.0-B2FHM$]" & vbCr & "; K1ABC-5 DE K2XYZ (FN20AA)" & vbCr)
             objStation.Send("FC EM TOCMS1 200 200 0" & vbCr & "F> 00" & vbCr)
-            Assert.True(WaitFor(Function() objStation.Received.Contains("FS Y")))
+            Assert.True(WaitFor(Function() objStation.Received.Contains("FS Y")), "step 2: " & Events())
             objStation.Send(MessageBlock("To CMS", bytToCMS))
-            Assert.True(WaitFor(Function() objStation.Received.Contains("FC EM FROMCMS1")))
+            Assert.True(WaitFor(Function() objStation.Received.Contains("FC EM FROMCMS1")), "step 3: " & Events())
             objStation.Send("FS Y" & vbCr)
-            Assert.True(WaitFor(Function() objStation.Received.Contains(Latin1(bytFromCMS))))
+            Assert.True(WaitFor(Function() objStation.Received.Contains(Latin1(bytFromCMS))), "step 4: " & Events())
             objStation.Send("FF" & vbCr)
-            Assert.True(WaitFor(Function() objStation.Received.Contains("FQ")))
+            Assert.True(WaitFor(Function() objStation.Received.Contains("FQ")), "step 5: " & Events())
             Assert.True(WaitFor(Function() Events().Contains("Session:"), 30))
         End Using
 
@@ -57,7 +57,7 @@ Public Class SessionTests
         'A second session past the daily limit is ended
         File.WriteAllText(strRoster, "K2XYZ, " & TimestampEx() & ", 1800" & vbCrLf)
         Using objStation As New Station(8620, "K2XYZ")
-            Assert.True(WaitFor(Function() objStation.Received.Contains("Daily time limit exceeded")))
+            Assert.True(WaitFor(Function() objStation.Received.Contains("Daily time limit exceeded")), "step 6: " & Events())
             Assert.True(WaitFor(Function() objStation.Closed))
         End Using
         CloseTNC()
