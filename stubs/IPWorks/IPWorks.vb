@@ -294,12 +294,8 @@ Namespace nsoftware.IPWorks
         End Sub
 
         Public Function FileExists() As Boolean
-            Try
-                Run(WebRequestMethods.Ftp.GetFileSize, RemoteFile)
-                Return True
-            Catch ex As WebException
-                Return False
-            End Try
+            Dim strNames As String = Latin1.GetString(Run(WebRequestMethods.Ftp.ListDirectory, ""))
+            Return Array.IndexOf(strNames.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries), RemoteFile) >= 0
         End Function
 
         Public Sub Download()

@@ -4,10 +4,12 @@ Public Class StartTests
 
     <Fact>
     Public Sub StartMakesFoldersReadsTheIniFileLogsOpenedAndSavesTheWindowOnExit()
-        Dim strFolder As String = Application.StartupPath & "/"
-        For Each strSub As String In {"Data", "Logs", "Messages", "Temp"}
-            If Directory.Exists(strFolder & strSub) Then Directory.Delete(strFolder & strSub, True)
-        Next
+        Using objFolder As New StartupFolder
+            StartAndExit(objFolder.Folder)
+        End Using
+    End Sub
+
+    Private Sub StartAndExit(strFolder As String)
         File.WriteAllText(strFolder & "RMS WINMOR.ini", "[Site Properties]" & vbCrLf & "Width=1000" & vbCrLf)
 
         Dim frmMain As New Main
@@ -28,7 +30,12 @@ Public Class StartTests
 
     <Fact>
     Public Sub GridSquaresAreKeptAcrossAnExitAndAStart()
-        Dim strFolder As String = Application.StartupPath & "/"
+        Using objFolder As New StartupFolder
+            KeepGridSquares(objFolder.Folder)
+        End Using
+    End Sub
+
+    Private Sub KeepGridSquares(strFolder As String)
         Directory.CreateDirectory(strFolder & "Data")
         File.WriteAllText(strFolder & "Data/Grid Squares.txt", "W1AW FN31PR" & vbCrLf)
 

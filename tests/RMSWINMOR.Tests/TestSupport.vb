@@ -81,6 +81,24 @@ Public Module TestSupport
 
 End Module
 
+''' <summary>
+''' Main and Autoupdate work in the program folder, Application.StartupPath, which under the test
+''' runner is the test host's folder: what a test makes there is removed afterwards.
+''' </summary>
+Public Class StartupFolder
+    Implements IDisposable
+
+    Public ReadOnly Folder As String = Application.StartupPath & "/"
+    Private ReadOnly arrBefore As String() = Directory.GetFileSystemEntries(Folder)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each strEntry As String In Directory.GetFileSystemEntries(Folder).Except(arrBefore)
+            If Directory.Exists(strEntry) Then Directory.Delete(strEntry, True) Else File.Delete(strEntry)
+        Next
+    End Sub
+
+End Class
+
 ''' <summary>A remote station on the TNC stand-in's radio port (command port + 2).</summary>
 Public Class Station
     Implements IDisposable
