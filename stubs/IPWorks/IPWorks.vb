@@ -211,9 +211,9 @@ Namespace nsoftware.IPWorks
             Set(value As Boolean)
                 If value And objClient Is Nothing Then
                     objClient = New UdpClient(AddressFamily.InterNetwork)
-                ElseIf Not value And objClient IsNot Nothing Then
-                    objClient.Close()
-                    objClient = Nothing
+                ElseIf Not value Then
+                    Dim objOld As UdpClient = Interlocked.Exchange(objClient, Nothing)
+                    If objOld IsNot Nothing Then objOld.Close()
                 End If
             End Set
         End Property

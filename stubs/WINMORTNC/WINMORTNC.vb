@@ -41,7 +41,12 @@ Module WINMORTNC
         Do
             Dim objClient As TcpClient = objListener.AcceptTcpClient()
             objClient.NoDelay = True
-            StartThread(Sub() objServe(objClient))
+            StartThread(Sub()
+                            Try
+                                objServe(objClient)
+                            Catch
+                            End Try
+                        End Sub)
         Loop
     End Sub
 
@@ -138,7 +143,8 @@ Module WINMORTNC
     End Sub
 
     Private Sub ServeData(objClient As TcpClient)
-        objData = objClient.GetStream()
+        Dim objOwn As Stream = objClient.GetStream()
+        objData = objOwn
         Dim bytBuffer(4095) As Byte
         Try
             Do
@@ -154,7 +160,7 @@ Module WINMORTNC
             Loop
         Catch
         End Try
-        If objData Is objClient.GetStream() Then objData = Nothing
+        If objData Is objOwn Then objData = Nothing
     End Sub
 
     Private Sub ServeStation(objClient As TcpClient)
@@ -188,13 +194,14 @@ Module WINMORTNC
             Loop
         Catch
         End Try
-        EndStation()
+        EndStation(objClient)
     End Sub
 
-    Private Sub EndStation()
+    'Ends the given station, or the one connected now
+    Private Sub EndStation(Optional objWhich As TcpClient = Nothing)
         Dim objOld As TcpClient = objStation
-        If objOld Is Nothing Then Exit Sub
-        objStation = Nothing
+        If objOld Is Nothing OrElse (objWhich IsNot Nothing AndAlso objWhich IsNot objOld) Then Exit Sub
+        If Interlocked.CompareExchange(objStation, Nothing, objOld) IsNot objOld Then Exit Sub
         objOld.Close()
         Report("NEWSTATE Disconnecting")
         Report("NEWSTATE Disconnected")
