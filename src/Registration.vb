@@ -30,7 +30,7 @@ Public Class Registration
         Me.CancelButton = btnCancel
     End Sub
 
-    Friend Shared Sub AddRow(ByVal tblLayout As TableLayoutPanel, ByVal strLabel As String, ByVal ctlValue As Control)
+    Private Shared Sub AddRow(ByVal tblLayout As TableLayoutPanel, ByVal strLabel As String, ByVal ctlValue As Control)
         tblLayout.Controls.Add(New Label With {.Text = strLabel, .AutoSize = True, .Anchor = AnchorStyles.Left})
         ctlValue.Width = 160
         tblLayout.Controls.Add(ctlValue)

@@ -49,11 +49,7 @@ Module CMS
     End Sub
 
     Private Function Latin1(strText As String) As Byte()
-        Dim bytText(strText.Length - 1) As Byte
-        For intIndex As Integer = 0 To strText.Length - 1
-            bytText(intIndex) = CByte(AscW(strText(intIndex)) And &HFF)
-        Next
-        Return bytText
+        Return Text.Encoding.GetEncoding(28591).GetBytes(strText)
     End Function
 
     Private Function ReadLine(objStream As Stream) As String

@@ -13,7 +13,6 @@ Module WINMORTNC
     Private objStation As TcpClient
     Private blnListen As Boolean = True
     Private intBandwidth As Integer = 1600
-    Private strStationCallsign As String = ""
     Private intBytesIn, intBytesOut As Integer
     Private strRegistrationFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WINMOR TNC.reg")
 
@@ -172,7 +171,7 @@ Module WINMORTNC
         Dim strCallsign As String = ReadLine(objStream)
         If strCallsign Is Nothing Then Exit Sub
         objStation = objClient
-        strStationCallsign = strCallsign.Trim.ToUpper
+        Dim strStationCallsign As String = strCallsign.Trim.ToUpper
         intBytesIn = 0
         intBytesOut = 0
         objData = Nothing
