@@ -62,8 +62,13 @@ Public Module TestSupport
         Assert.True(objWINMOR.Open())
     End Sub
 
+    'WINMOR.Close leaves its one-second timer running; in one test process that timer could still
+    'restart the program, and so close the WINMOR of a later test
     Public Sub CloseTNC()
-        If objWINMOR IsNot Nothing Then objWINMOR.Close()
+        If objWINMOR Is Nothing Then Exit Sub
+        Dim tmrOneSecond As Timers.Timer = CType(GetType(WINMOR).GetProperty("tmrOneSecond", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objWINMOR), Timers.Timer)
+        tmrOneSecond.Stop()
+        objWINMOR.Close()
         objWINMOR = Nothing
     End Sub
 
