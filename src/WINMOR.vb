@@ -549,7 +549,7 @@ Public Class WINMOR
             ' that average.
             strStatsLine = "***  Session:" & Format(dblConnectMinutes, "##0.0") & " min; Avg Thruput: " & CInt(intTotalSesssionBytes / dblConnectMinutes).ToString & " Bytes/min;  1 Min Peak Thruput: " & CInt(Math.Max(intPeakBPM, intTotalSesssionBytes / dblConnectMinutes)).ToString & " Bytes/min"
 
-            queEvents.Enqueue("G" & strStatsLine & vbCrLf)                                                    'Update events window
+            queEvents.Enqueue("G " & strStatsLine & vbCrLf)                                                    'Update events window
             queLogs.Enqueue("A" & strStatsLine)                                                               'Send to log
 
             If Not objAutoupdate Is Nothing Then objAutoupdate.blnAutoupdateOk = True

@@ -346,7 +346,8 @@ Namespace nsoftware.IPWorksZip
             Using objArchive As Compression.ZipArchive = Compression.ZipFile.OpenRead(ArchiveFile)
                 Dim strTarget As String = Path.Combine(ExtractToPath, strName)
                 Directory.CreateDirectory(Path.GetDirectoryName(strTarget))
-                Compression.ZipFileExtensions.ExtractToFile(objArchive.GetEntry(strName), strTarget, True)
+                'A folder entry (its name ends in "/") only makes the folder
+                If Not strName.EndsWith("/") Then Compression.ZipFileExtensions.ExtractToFile(objArchive.GetEntry(strName), strTarget, True)
             End Using
         End Sub
 

@@ -46,7 +46,7 @@ Public Class SessionTests
             Assert.True(WaitFor(Function() objStation.Received.Contains(Latin1(bytFromCMS))), "step 4: " & Events())
             objStation.Send("FF" & vbCr)
             Assert.True(WaitFor(Function() objStation.Received.Contains("FQ")), "step 5: " & Events())
-            Assert.True(WaitFor(Function() Events().Contains("Session:"), 30))
+            Assert.True(WaitFor(Function() Events().Contains("G ***  Session:"), 30))
         End Using
 
         Assert.Equal(bytToCMS, File.ReadAllBytes(Path.Combine(objCMS.Inbox, "TOCMS1.b2f")))

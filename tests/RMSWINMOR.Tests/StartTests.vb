@@ -54,7 +54,8 @@ Public Class StartTests
         Dim strFolder As String = NewProgramFolder()
         Dim strZip As String = strFolder & "RMS WINMOR Support.zip"
         Using objZip As ZipArchive = ZipFile.Open(strZip, ZipArchiveMode.Create)
-            For Each strName As String In {"Helper.dll", "Banner.txt"}
+            objZip.CreateEntry("Docs/")
+            For Each strName As String In {"Helper.dll", "Docs/Guide.txt", "Banner.txt"}
                 Using objWriter As New StreamWriter(objZip.CreateEntry(strName).Open())
                     objWriter.Write("contents of " & strName)
                 End Using
@@ -65,6 +66,7 @@ Public Class StartTests
 
         Assert.Equal("contents of Helper.dll", File.ReadAllText(strFolder & "Helper.dll"))
         Assert.Equal("contents of Banner.txt", File.ReadAllText(strFolder & "Data/Banner.txt"))
+        Assert.Equal("contents of Docs/Guide.txt", File.ReadAllText(strFolder & "Data/Docs/Guide.txt"))
         Assert.False(File.Exists(strZip))
     End Sub
 
