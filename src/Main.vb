@@ -79,6 +79,13 @@ Partial Public Class Main
 
             Me.Enabled = False
 
+            If objRadio IsNot Nothing Then
+                If blnDebugLog Then queLogs.Enqueue("CobjRadio.CloseRadio called in Main_FormClosing")
+
+                objRadio.CloseRadio()
+
+            End If
+
             '------------------------------------------------
             'Try to close WINMOR connection and TNC processes
             '------------------------------------------------
@@ -210,6 +217,10 @@ Partial Public Class Main
 
         Catch
         End Try
+
+        ' Mono's Application.Exit, which a restart calls, raises FormClosing but not FormClosed:
+        ' the logs thread, a foreground thread, is ended here once it has written the queue.
+        objLogs.Close()
 
     End Sub
 

@@ -336,13 +336,14 @@ Public Class Radio
     End Property
 #Region "GUI events"
     ''' <summary>
-    ''' Hide does not raise FormClosed, so the Icom marine REMOTE,OFF in Radio_FormClosed is not
-    ''' sent from here. The ports stay open for later use.
+    ''' Setting DialogResult ends the modal dialog with the other forms enabled again (under Mono,
+    ''' Hide leaves them disabled). It raises FormClosed, so an Icom marine radio is sent REMOTE,OFF
+    ''' from Radio_FormClosed; the ports stay open for later use.
     ''' </summary>
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
 
         PTT(False)
-        Me.Hide()
+        Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
 
     End Sub
 

@@ -66,6 +66,26 @@ Public Class ScheduleTests
         Assert.Equal(19200, objINIFile.GetInteger("WINMOR", "Control Baud", 0))
     End Sub
 
+    <Fact>
+    Public Sub TheRadioDialogsCloseButtonLeavesTheFormThatOpenedItEnabled()
+        NewProgramFolder()
+        Dim dlgScheduler As New Scheduler
+        dlgScheduler.Show()
+        objRadio = New Radio()
+        Dim tmrClose As New Windows.Forms.Timer With {.Interval = 500}
+        AddHandler tmrClose.Tick, Sub()
+                                      tmrClose.Stop()
+                                      objRadio.btnClose.PerformClick()
+                                  End Sub
+        tmrClose.Start()
+
+        dlgScheduler.btnRadio.PerformClick()
+
+        Assert.False(objRadio.Visible)
+        Assert.True(dlgScheduler.Enabled)
+        dlgScheduler.Dispose()
+    End Sub
+
 End Class
 
 Public Class ReportTests

@@ -29,6 +29,37 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub ARestartsApplicationExitClosesTheRadioAndEndsTheLogsThreadAfterTheClosedLine()
+        Using objFolder As New StartupFolder
+            Dim frmMain As New Main
+            frmMain.Show()
+            Dim thrLogs As Thread = CType(GetType(Logs).GetField("thrLogs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objLogs), Thread)
+            strCurrentSession = "Packet"
+            objINIFile.WriteString("Packet", "Control Port", "Via TNC")
+            objINIFile.WriteString("Packet", "Model", "Icom HF Marine Radios")
+            objRadio = New Radio()
+            strCurrentSession = "WINMOR"
+            Dim lstCommands As New List(Of String)
+            AddHandler objRadio.RadioCommand, Sub(bytCommand) lstCommands.Add(Latin1(bytCommand))
+
+            'Main runs in a message loop, as in the program, which also takes up the quit that
+            'Application.Exit posts
+            Dim tmrExit As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler tmrExit.Tick, Sub()
+                                         tmrExit.Stop()
+                                         Application.Exit()
+                                     End Sub
+            tmrExit.Start()
+            Application.Run(frmMain)
+            objRadio = Nothing
+
+            Assert.True(thrLogs.Join(10000))
+            Assert.Contains(lstCommands, Function(strCommand) strCommand.Contains("REMOTE,OFF"))
+            Assert.Contains("RMS WINMOR 1.0.0.0 Closed", File.ReadAllText(objFolder.Folder & "Logs/RMS WINMOR " & Format(Date.UtcNow, "yyyyMMdd") & ".log"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GridSquaresAreKeptAcrossAnExitAndAStart()
         Using objFolder As New StartupFolder
             KeepGridSquares(objFolder.Folder)
