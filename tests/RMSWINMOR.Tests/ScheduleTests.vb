@@ -30,23 +30,14 @@ Public Class ScheduleTests
         Scheduler.Intervals(1) = New Scheduler.Interval With {.Hertz = 0, .Mode = "1600"}
         Scheduler.Intervals(2) = New Scheduler.Interval With {.Hertz = 7103500, .Mode = "1600", .StartHour = (intHour + 1) Mod 24, .StopHour = (intHour + 2) Mod 24}
         Scheduler.Intervals(3) = New Scheduler.Interval With {.Hertz = 14103500, .Mode = "500", .StartHour = (intHour + 23) Mod 24, .StopHour = (intHour + 1) Mod 24}
-        'Mono can't open a pseudo-terminal as a serial port, so the radio is reached through the
-        'TNC, as in the program's other session types
-        strCurrentSession = "Packet"
-        objINIFile.WriteString("Packet", "Control Port", "Via TNC")
-        objINIFile.WriteString("Packet", "Model", "Icom Amateur Radios")
-        objINIFile.WriteString("Packet", "Icom Address", "94")
-        objRadio = New Radio()
-        strCurrentSession = "WINMOR"
-        Dim lstFrames As New List(Of String)
-        AddHandler objRadio.RadioCommand, Sub(bytCommand) lstFrames.Add(BitConverter.ToString(bytCommand))
+        Dim lstFrames As List(Of Byte()) = NewRadioViaTNC("Icom Amateur Radios", "94")
         OpenTNC(8630)
 
         Scheduler.RefreshThisHoursChannel()
 
         Assert.Equal(3, intCurrentInterval)
         Assert.Equal(14103500, intFrequency)
-        Assert.Contains(BitConverter.ToString(Latin1("#TRX T ")) & "-FE-FE-94-F1-05-00-20-10-14-00-FD", lstFrames)
+        Assert.Contains(BitConverter.ToString(Latin1("#TRX T ")) & "-FE-FE-94-F1-05-00-20-10-14-00-FD", lstFrames.Select(Function(bytFrame) BitConverter.ToString(bytFrame)))
         Assert.True(WaitFor(Function() objWINMOR.Bandwidth = 500))
         Assert.Contains("B 14103.5 kHz|G WINMOR 500", MainDisplay())
         CloseTNC()

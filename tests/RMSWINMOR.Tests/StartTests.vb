@@ -34,13 +34,7 @@ Public Class StartTests
             Dim frmMain As New Main
             frmMain.Show()
             Dim thrLogs As Thread = CType(GetType(Logs).GetField("thrLogs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objLogs), Thread)
-            strCurrentSession = "Packet"
-            objINIFile.WriteString("Packet", "Control Port", "Via TNC")
-            objINIFile.WriteString("Packet", "Model", "Icom HF Marine Radios")
-            objRadio = New Radio()
-            strCurrentSession = "WINMOR"
-            Dim lstCommands As New List(Of String)
-            AddHandler objRadio.RadioCommand, Sub(bytCommand) lstCommands.Add(Latin1(bytCommand))
+            Dim lstFrames As List(Of Byte()) = NewRadioViaTNC("Icom HF Marine Radios", "01")
 
             'Main runs in a message loop, as in the program, which also takes up the quit that
             'Application.Exit posts
@@ -54,7 +48,7 @@ Public Class StartTests
             objRadio = Nothing
 
             Assert.True(thrLogs.Join(10000))
-            Assert.Contains(lstCommands, Function(strCommand) strCommand.Contains("REMOTE,OFF"))
+            Assert.Contains(lstFrames, Function(bytFrame) Latin1(bytFrame).Contains("REMOTE,OFF"))
             Assert.Contains("RMS WINMOR 1.0.0.0 Closed", File.ReadAllText(objFolder.Folder & "Logs/RMS WINMOR " & Format(Date.UtcNow, "yyyyMMdd") & ".log"))
         End Using
     End Sub

@@ -62,6 +62,20 @@ Public Module TestSupport
         Assert.True(objWINMOR.Open())
     End Sub
 
+    'Mono can't open a pseudo-terminal as a serial port, so the radio is reached through the TNC,
+    'as in the program's other session types; the frames it sends are listed
+    Public Function NewRadioViaTNC(strModel As String, strIcomAddress As String) As List(Of Byte())
+        strCurrentSession = "Packet"
+        objINIFile.WriteString("Packet", "Control Port", "Via TNC")
+        objINIFile.WriteString("Packet", "Model", strModel)
+        objINIFile.WriteString("Packet", "Icom Address", strIcomAddress)
+        objRadio = New Radio()
+        strCurrentSession = "WINMOR"
+        Dim lstFrames As New List(Of Byte())
+        AddHandler objRadio.RadioCommand, Sub(bytCommand) lstFrames.Add(bytCommand)
+        Return lstFrames
+    End Function
+
     'WINMOR.Close leaves its one-second timer running; in one test process that timer could still
     'restart the program, and so close the WINMOR of a later test
     Public Sub CloseTNC()
