@@ -118,7 +118,8 @@ Public Class Autoupdate
         Dim strArrFiles() As String = strVersionData(1).Split("?"c)
 
         For Each strFile In strArrFiles
-            If Not DownloadFile("\Autoupdate\" & Application.ProductName, CStr(strFile), strExecutionDirectory & "Autoupdate\" & CStr(strFile)) Then
+            ' A name with a path would be written outside the program folder, so the update is dropped
+            If strFile.IndexOfAny("\/:".ToCharArray) <> -1 OrElse Not DownloadFile("\Autoupdate\" & Application.ProductName, CStr(strFile), strExecutionDirectory & "Autoupdate\" & CStr(strFile)) Then
                 My.Computer.FileSystem.DeleteDirectory(strExecutionDirectory & "Autoupdate", FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Exit Sub
             End If
@@ -174,7 +175,7 @@ Public Class Autoupdate
                 End If
             Next i
         Catch
-            blnNewVersion = True
+            blnNewVersion = False
         End Try
 
         Return blnNewVersion
