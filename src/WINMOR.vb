@@ -594,12 +594,13 @@ Public Class WINMOR
             intTNCProcessId = objINIFile.GetInteger("WINMOR TNC", "Process Id", -1)
 
             ' A TNC process id saved by an earlier run is killed before a new TNC is started, so
-            ' two TNCs do not compete for the same ports.
+            ' two TNCs do not compete for the same ports; only while the id still names a process
+            ' of the TNC's saved name, as another program may have the id now.
             If intTNCProcessId <> -1 Then
                 Try
                     Dim objProcess As Process
                     objProcess = Process.GetProcessById(intTNCProcessId)          'Attempt to launch a connection to this process
-                    If Not IsNothing(objProcess) Then
+                    If Not IsNothing(objProcess) AndAlso objProcess.ProcessName = objINIFile.GetString("WINMOR TNC", "Process Name", "") Then
                         objProcess.Kill()                                                   'Stop it if it is running....
                         System.Threading.Thread.Sleep(1000)                                 'Give it a little time to stop
                     End If
@@ -626,6 +627,10 @@ Public Class WINMOR
                 queLogs.Enqueue("B[WINMOR.Open] Unable to start 'WINMOR TNC.exe' - Closing")   'Usually can't find the file or can't permit it to run
             Else
                 objINIFile.WriteInteger("WINMOR TNC", "Process Id", intTNCProcessId)
+                Try
+                    objINIFile.WriteString("WINMOR TNC", "Process Name", Process.GetProcessById(intTNCProcessId).ProcessName)
+                Catch
+                End Try
                 objINIFile.Flush()
             End If
 

@@ -34,10 +34,15 @@ Public Class TNCTests
     <Fact>
     Public Sub OpenSetsUpTheTNCShowsItsVersionAndCloseEndsIt()
         NewProgramFolder()
+        'The process id saved by an earlier run now belongs to another program
+        Dim objOther As Process = Process.Start(New ProcessStartInfo("sleep", "60") With {.UseShellExecute = False})
+        objINIFile.WriteInteger("WINMOR TNC", "Process Id", objOther.Id)
         OpenTNC(8600)
         Dim intProcessId As Integer = intTNCProcessId
         Assert.Contains("G *** TNC Version ", Events())
         Assert.True(File.Exists(strExecutionDirectory & "WINMOR TNC.reg"))
+        Assert.False(objOther.HasExited)
+        objOther.Kill()
 
         CloseTNC()
         Assert.True(Process.GetProcesses().All(Function(p) p.Id <> intProcessId))
