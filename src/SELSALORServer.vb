@@ -32,9 +32,11 @@ Public Class SELSALORServers
     End If
 
 
-    If UseRMSRelay And blnRMSRelayBypass = False Then
-      Exit Sub
-    End If
+    'While the RMS Relay answers, it is retested, so that the CMS sites take over when it stops
+    Do While UseRMSRelay And blnRMSRelayBypass = False
+      Thread.Sleep(10000)
+      blnRMSRelayBypass = TestServer(RMSRelayAddress) = False
+    Loop
 
 
     Try
@@ -257,7 +259,7 @@ Public Class SELSALORServers
 
   Public Function TestServer(ByVal strIPAddress As String) As Boolean
 
-    Dim objSELSALORServerTest As New nsoftware.IPWorks.Ipport
+    Dim objSELSALORServerTest As nsoftware.IPWorks.Ipport = Nothing
 
     Try
       objSELSALORServerTest = New Ipport
@@ -266,11 +268,13 @@ Public Class SELSALORServers
 
       objSELSALORServerTest.Connect(strIPAddress, 8772)
     Catch
+      If objSELSALORServerTest IsNot Nothing Then objSELSALORServerTest.Dispose()
       objSELSALORServerTest = Nothing
       Return False
     End Try
 
     If objSELSALORServerTest IsNot Nothing Then objSELSALORServerTest.Disconnect()
+    If objSELSALORServerTest IsNot Nothing Then objSELSALORServerTest.Dispose()
     objSELSALORServerTest = Nothing
 
     Return True

@@ -59,6 +59,26 @@ Public Class CMSSearchTests
     End Sub
 
     <Fact>
+    Public Sub AnRMSRelayThatStopsAnsweringFailsOverToACMSSite()
+        NewProgramFolder()
+        SELSALORServers.UseRMSRelay = True
+        SELSALORServers.RMSRelayAddress = "127.0.0.2"
+        Dim objRelay As New TcpListener(IPAddress.Parse("127.0.0.2"), 8772)
+        objRelay.Start()
+        objSELSALORServers = New SELSALORServers
+        Try
+            'The relay answers the first test, then stops
+            objRelay.AcceptTcpClient().Close()
+            Assert.Equal("127.0.0.2", objSELSALORServers.GetCurrentCMSSite())
+            objRelay.Stop()
+            Assert.True(WaitFor(Function() objSELSALORServers.GetCurrentCMSSite().EndsWith(".cms.example"), 60))
+        Finally
+            objRelay.Stop()
+            objSELSALORServers.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NoCMSIsShownAsNoCMS()
         SELSALORServers.UseRMSRelay = False
         Dim frmMain As New Main
