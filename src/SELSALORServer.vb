@@ -521,7 +521,7 @@ Public Class WLWAccess
       Next
       Return dstReturn
     Catch
-      MsgBox("[WLWAccess.FillDataSet] " & Err.Description)
+      Err.Raise(32028, , "[WLWAccess.FillDataSet] " & Err.Description)
       Return Nothing
     End Try
   End Function
@@ -532,6 +532,7 @@ Public Class WLWAccess
     tmrTCP.Start()
 
     strErrorResponse = ""
+    intReturn = -1
 
     blnStart = True
     blnAborted = False
@@ -643,7 +644,7 @@ Public Class WLWAccess
     sbuResponse.Append(strBuffer)
     intCount += strBuffer.Length
     If intCount > intLength Then
-      blnComplete = True
+      blnAborted = True
       strErrorResponse = "[45005] Record length does not match record size field"
       CloseTCPPort()
     ElseIf intCount = intLength Then
@@ -687,9 +688,10 @@ Public Class WLWAccess
         blnComplete = True
       Case "08"
         strReturn = strResponse.Substring(9)
+        intReturn = 0
         blnComplete = True
     End Select
-    Close()
+    CloseTCPPort()
   End Sub
 
   Private Sub CloseTCPPort()

@@ -107,3 +107,44 @@ Public Class CMSSearchTests
     End Sub
 
 End Class
+
+Public Class DatabaseAccessTests
+
+    'The database server played on a port of the test's own: each connection gets a challenge, then
+    'the echo of its query, and the third a record longer than its length field
+    Private Sub Serve(objListener As TcpListener)
+        For intQuery As Integer = 1 To 3
+            Using objClient As TcpClient = objListener.AcceptTcpClient(), objStream As NetworkStream = objClient.GetStream()
+                objStream.Write(Latin1("12345"), 0, 5)
+                Dim bytQuery(8191) As Byte
+                Dim intRead As Integer = objStream.Read(bytQuery, 0, bytQuery.Length)
+                Dim strText As String = Latin1(bytQuery.Take(intRead).ToArray).Substring(33)
+                Dim strRecord As String = "08" & Format(If(intQuery = 3, 1, strText.Length), "0000000") & strText
+                objStream.Write(Latin1(strRecord), 0, strRecord.Length)
+                objClient.Client.Shutdown(SocketShutdown.Send)
+                objStream.Read(bytQuery, 0, bytQuery.Length)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub QueriesFollowOneAnotherAndARecordLongerThanItsLengthFails()
+        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
+        objListener.Start()
+        Dim thrServer As New Thread(Sub() Serve(objListener)) With {.IsBackground = True}
+        thrServer.Start()
+        Dim objAccess As New WLWAccess("K1ABC")
+        Dim objPort As nsoftware.IPWorks.Ipport = CType(GetType(WLWAccess).GetProperty("objIpport", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objAccess), nsoftware.IPWorks.Ipport)
+        objPort.RemoteHost = "127.0.0.1"
+        objPort.RemotePort = CType(objListener.LocalEndpoint, IPEndPoint).Port
+        Try
+            Assert.True(objAccess.IsHostResponding())
+            Assert.True(objAccess.IsHostResponding())
+            Assert.False(objAccess.IsHostResponding())
+        Finally
+            objAccess.Close()
+            objListener.Stop()
+        End Try
+    End Sub
+
+End Class
