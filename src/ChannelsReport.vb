@@ -10,6 +10,7 @@ Public Class ChannelsReport
     Public Sub Close()
         Try
             If Not thrReport Is Nothing Then thrReport.Abort()
+            If Not thrReport Is Nothing Then thrReport.Join()
             If Not objUdpport Is Nothing Then
                 objUdpport.Dispose()
                 objUdpport = Nothing
@@ -19,7 +20,9 @@ Public Class ChannelsReport
     End Sub
 
     Private Sub OnStart(ByVal s As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles tmrStart.Elapsed
-        UpdateRMSChannelsThread()
+        thrReport = New System.Threading.Thread(AddressOf UpdateRMSChannelsThread)
+        thrReport.IsBackground = True
+        thrReport.Start()
     End Sub
 
     Public Sub New()
@@ -32,6 +35,7 @@ Public Class ChannelsReport
     Public Sub RemoveChannels()
 
         If Not thrReport Is Nothing Then thrReport.Abort()
+        If Not thrReport Is Nothing Then thrReport.Join()
         thrReport = Nothing
 
         If Not objUdpport Is Nothing Then

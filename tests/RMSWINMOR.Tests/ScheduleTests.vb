@@ -108,4 +108,31 @@ Public Class ReportTests
         Assert.Equal({"03K1ABC-5", "04K1ABC-5"}, lstDatagrams.Skip(lstDatagrams.Count - 2))
     End Sub
 
+    <Fact>
+    Public Sub RemovingTheChannelsStopsAReportUnderWay()
+        NewProgramFolder()
+        Scheduler.Intervals(1) = New Scheduler.Interval With {.Hertz = 14103500, .Mode = "1600", .StartHour = 0, .StopHour = 12}
+        For i As Integer = 2 To 6
+            Scheduler.Intervals(i) = New Scheduler.Interval With {.Mode = "1600"}
+        Next
+        objWINMOR = New WINMOR()
+        Dim lstDatagrams As New List(Of String)
+        Using objListener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 8778))
+            objListener.Client.ReceiveTimeout = 40000
+            Dim objReport As New ChannelsReport
+            Assert.StartsWith("02", Latin1(objListener.Receive(Nothing)))
+            objReport.RemoveChannels()
+            objListener.Client.ReceiveTimeout = 10000
+            Try
+                Do
+                    lstDatagrams.Add(Latin1(objListener.Receive(Nothing)))
+                Loop
+            Catch ex As SocketException
+            End Try
+            objReport.Close()
+        End Using
+
+        Assert.Equal({"04K1ABC-5", "04K1ABC-5"}, lstDatagrams)
+    End Sub
+
 End Class
