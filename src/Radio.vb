@@ -706,7 +706,7 @@ Public Class Radio
         If strModel = "Icom Amateur Radios" Or strModel = "Icom Amateur Radios (Early)" Then
             strResponse = "[" & Hex(objControlPort.ReadByte()) & "]"
             RaiseEvent RadioResponse(strResponse)
-        ElseIf objControlPort IsNot Nothing And objControlPort.IsOpen Then
+        ElseIf objControlPort IsNot Nothing AndAlso objControlPort.IsOpen Then
             strResponse = objControlPort.ReadExisting
             RaiseEvent RadioResponse(strResponse)
 
@@ -721,6 +721,10 @@ Public Class Radio
         ' Creates serial port object, opens port, and defines
         ' handshaking
 
+        If strAntennaPort = "None" And objAntennaPort IsNot Nothing Then
+            objAntennaPort.Dispose()
+            objAntennaPort = Nothing
+        End If
         If strAntennaPort = "None" Then Return True
 
         Try
@@ -845,11 +849,13 @@ Public Class Radio
         ' handshaking
 
         If strPTTPort.StartsWith("COM") = False Then
+            If objPTTPort IsNot Nothing Then objPTTPort.Dispose()
             objPTTPort = Nothing
             Return True
         End If
 
         If strPTTPort = strControlPort And strPTTPort.StartsWith("COM") Then
+            If objPTTPort IsNot Nothing Then objPTTPort.Dispose()
             objPTTPort = Nothing
             Return True
         End If
@@ -1084,8 +1090,8 @@ Public Class Radio
                 SendNMEACommand(ComputeNMEACommand("REMOTE,ON"))
                 SendNMEACommand(ComputeNMEACommand("MODE,USB"))
                 ' Frequency in MHz with six decimals: 7,103,500 gives "7.102000".
-                SendNMEACommand(ComputeNMEACommand("RXF," & Format((intHertz - 1500) / 1000000, "#0.000000")))
-                SendNMEACommand(ComputeNMEACommand("TXF," & Format((intHertz - 1500) / 1000000, "#0.000000")))
+                SendNMEACommand(ComputeNMEACommand("RXF," & ((intHertz - 1500) / 1000000).ToString("#0.000000", Globalization.CultureInfo.InvariantCulture)))
+                SendNMEACommand(ComputeNMEACommand("TXF," & ((intHertz - 1500) / 1000000).ToString("#0.000000", Globalization.CultureInfo.InvariantCulture)))
 
         End Select
 

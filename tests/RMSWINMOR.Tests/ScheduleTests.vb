@@ -44,6 +44,20 @@ Public Class ScheduleTests
     End Sub
 
     <Fact>
+    Public Sub AnIcomMarineRadioIsTunedWithADecimalPointUnderACommaLocale()
+        NewProgramFolder()
+        Dim lstFrames As List(Of Byte()) = NewRadioViaTNC("Icom HF Marine Radios", "01")
+        Dim objCulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            objRadio.SetFrequency(7103500)
+        Finally
+            Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
+        Assert.Contains(lstFrames, Function(bytFrame) Latin1(bytFrame).StartsWith("$PICOA,90,01,RXF,7.102000*"))
+    End Sub
+
+    <Fact>
     Public Sub TheRadioDialogSavesItsSettings()
         Dim strFolder As String = NewProgramFolder()
         Dim dlgRadio As New Radio()
