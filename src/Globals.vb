@@ -109,7 +109,7 @@ Public Module Globals
 
         If Globals.IsValidCallsign(strCallsign) Then
             If Globals.IsValidGridSquare(strGridSquare.ToUpper) Then
-                If dicGridSquares.ContainsKey(strCallsign) Then dicGridSquares.Remove(strCallsign)
+                If dicGridSquares.ContainsKey(strCallsign.ToUpper) Then dicGridSquares.Remove(strCallsign.ToUpper)
                 dicGridSquares.Add(strCallsign.ToUpper, strGridSquare.ToUpper)
             End If
         End If
@@ -260,7 +260,7 @@ Public Module Globals
         If objRegEx.IsMatch(strCallsign) Then Return True
         objRegEx = New Regex("^[Vv][AEOYaeoy]")
         If objRegEx.IsMatch(strCallsign) Then Return True
-        objRegEx = New Regex("^[Xx][Ex]")
+        objRegEx = New Regex("^[Xx][Ee]")
         If objRegEx.IsMatch(strCallsign) Then Return True
 
         Return False

@@ -236,11 +236,10 @@ Public Class TelnetLink
             Dim intLeft As Integer = strText.IndexOf("(")
             Dim intRight As Integer = strText.IndexOf(")")
 
-            ' A "(" at index 0 is not accepted. Exactly six characters after "(" are taken, e.g.
-            ' "; X (ABCDEF)" gives "ABCDEF"; if fewer remain, the exception leaves strGridSquare
-            ' empty.
+            ' A "(" at index 0 is not accepted. Up to six characters between "(" and ")" are taken,
+            ' e.g. "; X (ABCDEF)" gives "ABCDEF" and "; X (FN42) Y" gives "FN42".
             If intLeft > 0 And intRight > intLeft Then
-                strGridSquare = strText.ToUpper.Substring(intLeft + 1, 6)
+                strGridSquare = strText.ToUpper.Substring(intLeft + 1, Math.Min(6, intRight - intLeft - 1))
                 Globals.queMainDisplay.Enqueue("C " & strGridSquare)
             End If
 

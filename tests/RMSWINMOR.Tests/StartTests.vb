@@ -135,6 +135,10 @@ Public Class HousekeepingTests
         Assert.EndsWith(" K2XYZ (FN20BB)", strLines(0))
         Assert.EndsWith(" W2NEW (FN20AA)", strLines(1))
         Assert.Equal("FN20BB", GetGridSquare("K2XYZ"))
+
+        'The same station heard again, its callsign in lowercase
+        OnCallsignHeard("MONCALL k2xyz (FN20CC)")
+        Assert.Equal("FN20CC", GetGridSquare("K2XYZ"))
     End Sub
 
 End Class
