@@ -437,7 +437,9 @@ Partial Public Class Main
 
             If _dlgLogs.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Try
-                    Process.Start(_dlgLogs.FileName)
+                    For Each strLogFile As String In _dlgLogs.FileNames
+                        Process.Start(strLogFile)
+                    Next
 
                 Catch
                     MsgBox(Err.Description, MsgBoxStyle.Information)
@@ -857,7 +859,7 @@ Partial Public Class Main
                                 ' once closing has begun.
                                 If blnClosing Then Exit Sub
 
-                                If ex.Message.IndexOf("Aborted") <> -1 Then
+                                If ex.Message.IndexOf("Aborted") = -1 Then
                                     queLogs.Enqueue("B[Main.PollThread A] " & strFilename & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
 
                                 End If
@@ -896,7 +898,7 @@ Partial Public Class Main
                 Catch ex As Exception
                     If blnClosing Then Exit Do
 
-                    If ex.Message.IndexOf("Aborted") <> -1 Then
+                    If ex.Message.IndexOf("Aborted") = -1 Then
                         queLogs.Enqueue("B[Main.PollThread C] " & ex.Message & vbCrLf & ex.StackTrace)
                         MsgBox(ex.Message & vbCrLf & ex.StackTrace & vbCrLf & vbCrLf & "Check exception log...")
 
