@@ -604,20 +604,20 @@ Public Class Radio
     Private Function ConcatByteArrays(ByVal bytFirst() As Byte, ByVal bytSecond() As Byte) As Byte()
         'combines two arrays, returns as single array
 
-        Dim blnAL As New ArrayList
-        Dim blnTemp As Byte
-        For Each blnTemp In bytFirst
-            blnAL.Add(blnTemp)
+        Dim aryBytes As New ArrayList
+        Dim bytByte As Byte
+        For Each bytByte In bytFirst
+            aryBytes.Add(bytByte)
         Next
 
-        For Each blnTemp In bytSecond
-            blnAL.Add(blnTemp)
+        For Each bytByte In bytSecond
+            aryBytes.Add(bytByte)
         Next
 
-        Dim blnConcat((bytFirst.Length + bytSecond.Length) - 1) As Byte
-        blnAL.CopyTo(blnConcat)
+        Dim bytConcat((bytFirst.Length + bytSecond.Length) - 1) As Byte
+        aryBytes.CopyTo(bytConcat)
 
-        Return blnConcat
+        Return bytConcat
 
     End Function
     ''' <summary>
@@ -693,8 +693,8 @@ Public Class Radio
             blnPTTRTS = CBool(objINIFile.GetString(strSubject, "PTT RTS", "True"))
         Else
             strPTTPort = "Via TNC"
-            blnPTTDTR = CBool(False)
-            blnPTTRTS = CBool(False)
+            blnPTTDTR = False
+            blnPTTRTS = False
         End If
     End Sub
     Private Sub OnRadioResponse(ByVal s As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles objControlPort.DataReceived
@@ -1654,8 +1654,8 @@ Public Class Radio
         End If
 
         objINIFile.WriteInteger(strSubject, "Antenna Baud", intAntennaBaud)
-        objINIFile.WriteInteger(strSubject, "PTT Baud", CInt(intPTTBaud.ToString))
-        objINIFile.WriteInteger(strSubject, "Control Baud", CInt(intControlBaud.ToString))
+        objINIFile.WriteInteger(strSubject, "PTT Baud", intPTTBaud)
+        objINIFile.WriteInteger(strSubject, "Control Baud", intControlBaud)
         objINIFile.WriteString(strSubject, "Antenna Control", strAntennaControl)
         objINIFile.WriteString(strSubject, "Antenna RTS", blnAntennaRTS.ToString)
         objINIFile.WriteString(strSubject, "Antenna DTR", blnAntennaDTR.ToString)
