@@ -514,8 +514,8 @@ Public Class WLWAccess
       Next
       'This loads the translated data into the rows
       For Each strRow In aryRows
-        If IsDate(CType(strRow, String())(0)) Then
-          CType(strRow, String())(0) = Format(CDate(CType(strRow, String())(0)), "yyyy/MM/dd HH:mm")
+        If IsDate(strRow(0)) Then
+          strRow(0) = Format(CDate(strRow(0)), "yyyy/MM/dd HH:mm")
         End If
         dstReturn.Tables(0).Rows.Add(CType(strRow, Object()))
       Next
@@ -653,7 +653,6 @@ Public Class WLWAccess
   End Sub
 
   Private Sub ProcessResponse(ByVal strResponse As String)
-    Dim i As Integer
     Dim strHeader As String = strResponse.Substring(0, 2)
     Dim strDatabaseRow() As String
     Dim strRecords() As String
@@ -677,7 +676,6 @@ Public Class WLWAccess
           strRecords = strResponse.Substring(9).Split(New Char() {Chr(2)})
           For Each strRecord In strRecords
             strDatabaseRow = strRecord.Split(Chr(1))
-            i += 1
             aryRows.Add(strDatabaseRow)
           Next
         End If
