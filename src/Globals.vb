@@ -39,7 +39,7 @@ Public Module Globals
     Public intPeakBPM As Integer
     Public intSecondsRemainingToday As Integer
     Public intTNCProcessId As Integer = -1
-    Public intTotalSesssionBytes As Integer
+    Public intTotalSessionBytes As Integer
     Public objAutoupdate As Autoupdate
     Public objChannelsReport As ChannelsReport
     Public objINIFile As RMS_WINMOR.INIFile

@@ -260,7 +260,7 @@ Public Class WINMOR
             ' The response is uppercased before it is split. Select Case uses Option Compare Text,
             ' so state names such as "ConnectPending" in NewTNCState and ShowTNC still match the
             ' uppercased words.
-            strCommand = strResponse.ToUpper.Split(CType(" ", Char()))     'Format into command/response array
+            strCommand = strResponse.ToUpper.Split(" "c)     'Format into command/response array
 
             ' PTT responses are the only ones left out of the debug log.
             If blnDebugLog And Not strCommand(0) = "PTT" Then queLogs.Enqueue("D" & strResponse.ToUpper)
@@ -384,7 +384,7 @@ Public Class WINMOR
                 intDataInConfirmed = CInt(strSplit(2))
                 intDataOutQueued = CInt(strSplit(3))
                 intDataOutConfirmed = CInt(strSplit(4))
-                intTotalSesssionBytes = intDataInConfirmed + intDataOutConfirmed
+                intTotalSessionBytes = intDataInConfirmed + intDataOutConfirmed
                 queMainDisplay.Enqueue("E In " & intDataInQueued.ToString & "/" & intDataInConfirmed.ToString)
                 queMainDisplay.Enqueue("F Out " & intDataOutQueued.ToString & "/" & intDataOutConfirmed.ToString)
                 intBPM = CInt(strSplit(5))
@@ -461,7 +461,7 @@ Public Class WINMOR
             If Not objAutoupdate Is Nothing Then objAutoupdate.blnAutoupdateOk = False
             dttActivity = Now                       'Use to monitor for link idle timeout
             intPeakBPM = 0                          'Track peak BPM thruput
-            intTotalSesssionBytes = 0               'Running total of bytes during session
+            intTotalSessionBytes = 0               'Running total of bytes during session
             dttSessionStart = Now                   'Used to timeout max length sessions
             dttSessionEnd = dttSessionStart         'Differs after session end
 
@@ -547,7 +547,7 @@ Public Class WINMOR
             ' The average is total bytes divided by minutes. For example, 6000 bytes over 12.5
             ' minutes gives 480 Bytes/min. The reported peak is the larger of the peak BPM and
             ' that average.
-            strStatsLine = "***  Session:" & Format(dblConnectMinutes, "##0.0") & " min; Avg Thruput: " & CInt(intTotalSesssionBytes / dblConnectMinutes).ToString & " Bytes/min;  1 Min Peak Thruput: " & CInt(Math.Max(intPeakBPM, intTotalSesssionBytes / dblConnectMinutes)).ToString & " Bytes/min"
+            strStatsLine = "***  Session:" & Format(dblConnectMinutes, "##0.0") & " min; Avg Thruput: " & CInt(intTotalSessionBytes / dblConnectMinutes).ToString & " Bytes/min;  1 Min Peak Thruput: " & CInt(Math.Max(intPeakBPM, intTotalSessionBytes / dblConnectMinutes)).ToString & " Bytes/min"
 
             queEvents.Enqueue("G " & strStatsLine & vbCrLf)                                                    'Update events window
             queLogs.Enqueue("A" & strStatsLine)                                                               'Send to log
@@ -614,7 +614,7 @@ Public Class WINMOR
             Try
                 ' The TNC gets its address and command port on the command line. Shell returns the
                 ' new process id.
-                intTNCProcessId = Shell(strExecutionDirectory & "WINMOR TNC.exe " & TNCAddress & " " & CType(TCPPort, String), AppWinStyle.NormalFocus, False)
+                intTNCProcessId = Shell(strExecutionDirectory & "WINMOR TNC.exe " & TNCAddress & " " & TCPPort.ToString, AppWinStyle.NormalFocus, False)
             Catch
                 queLogs.Enqueue("B[WINMOR.Open] Unable to start 'WINMOR TNC.exe' - Closing")   'Usually can't find the file or can't permit it to run
                 Main.Close()
