@@ -119,7 +119,7 @@ Public Class Autoupdate
 
         For Each strFile In strArrFiles
             ' A name with a path would be written outside the program folder, so the update is dropped
-            If strFile.IndexOfAny("\/:".ToCharArray) <> -1 OrElse Not DownloadFile("\Autoupdate\" & Application.ProductName, CStr(strFile), strExecutionDirectory & "Autoupdate\" & CStr(strFile)) Then
+            If strFile.IndexOfAny("\/:".ToCharArray) <> -1 OrElse Not DownloadFile("\Autoupdate\" & Application.ProductName, strFile, strExecutionDirectory & "Autoupdate\" & strFile) Then
                 My.Computer.FileSystem.DeleteDirectory(strExecutionDirectory & "Autoupdate", FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Exit Sub
             End If
@@ -254,7 +254,7 @@ Public Class Autoupdate
 
     Private Sub WriteAutoupdateLog(ByVal strData As String)
         Try
-            Dim strLogFile As String = strExecutionDirectory & "\Logs" & "\" & Application.ProductName & " Autoupdate " & Format(DateTime.UtcNow, "yyyyMMdd") & ".log"
+            Dim strLogFile As String = strExecutionDirectory & "\Logs\" & Application.ProductName & " Autoupdate " & Format(DateTime.UtcNow, "yyyyMMdd") & ".log"
             My.Computer.FileSystem.WriteAllText(strLogFile, TimestampEx() & "  " & strData & vbCrLf, True)
         Catch
         End Try

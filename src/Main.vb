@@ -314,7 +314,7 @@ Partial Public Class Main
 
                 ' Applied before the menu is enabled and before the TNC is started, so extracted
                 ' program files are in place before first use.
-                ProcessSupportFile((strExecutionDirectory & "\RMS WINMOR Support.zip"))
+                ProcessSupportFile(strExecutionDirectory & "\RMS WINMOR Support.zip")
 
             End If
 
@@ -395,9 +395,9 @@ Partial Public Class Main
 
     Private Sub mnuHelpAbout_Click(ByVal s As System.Object, ByVal e As System.EventArgs) Handles mnuHelpAbout.Click
 
-        Dim _dlgAbout As New About
+        Dim dlgAbout As New About
 
-        _dlgAbout.ShowDialog()
+        dlgAbout.ShowDialog()
 
     End Sub
 
@@ -428,16 +428,16 @@ Partial Public Class Main
     Private Sub mnuLogs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLogs.Click
 
         Try
-            Dim _dlgLogs As New OpenFileDialog
-            _dlgLogs.Title = "Select a Log File to View..."
-            _dlgLogs.InitialDirectory = strLogDirectory
-            _dlgLogs.Filter = "Log File(*.log; *.zip)|*.log;*.zip"
-            _dlgLogs.RestoreDirectory = True
-            _dlgLogs.Multiselect = True
+            Dim dlgLogs As New OpenFileDialog
+            dlgLogs.Title = "Select a Log File to View..."
+            dlgLogs.InitialDirectory = strLogDirectory
+            dlgLogs.Filter = "Log File(*.log; *.zip)|*.log;*.zip"
+            dlgLogs.RestoreDirectory = True
+            dlgLogs.Multiselect = True
 
-            If _dlgLogs.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            If dlgLogs.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Try
-                    For Each strLogFile As String In _dlgLogs.FileNames
+                    For Each strLogFile As String In dlgLogs.FileNames
                         Process.Start(strLogFile)
                     Next
 

@@ -547,7 +547,7 @@ Public Class TelnetLink
 
                 ' Blank or ";" lines from the radio while binary flows to it are dropped without
                 ' reaching the server; any other line ends the binary phase and is relayed.
-                If strFromTNC.Trim.Trim = "" Then 'probably collision
+                If strFromTNC.Trim = "" Then 'probably collision
                     Exit Sub
                 ElseIf strFromTNC.StartsWith(";") Then 'collision
                     Exit Sub
@@ -623,8 +623,7 @@ Public Class TelnetLink
 
             If blnUpdated = False Then
                 ' intSeconds is still zero here, so a new entry holds only this session's seconds.
-                Dim strM As String = strCallsign.ToUpper.Trim & ", " & Globals.TimestampEx & ", " & (intSecondsUsedThisSession + intSeconds).ToString
-                sbdNewRoster.Append(strM & vbCrLf)
+                sbdNewRoster.Append(strCallsign.ToUpper.Trim & ", " & Globals.TimestampEx & ", " & (intSecondsUsedThisSession + intSeconds).ToString & vbCrLf)
             End If
 
             Try
