@@ -87,12 +87,12 @@ Public Class ChannelsReport
                 GetSavedIntervals()
             End If
 
-            If Intervals(1).Hertz > 30 * 60 * 1000 Then
+            If Intervals(1).Hertz > 1800000 Then
 
                 ' Remove and rebuild all channels
                 For i = 1 To 6
                     Dim IntervalThis As Scheduler.Interval = Intervals(i)
-                    If IntervalThis.Hertz > (30 * 60 * 1000) Then
+                    If IntervalThis.Hertz > 1800000 Then
 
                         Dim strHz As String = CInt(100 * System.Math.Round(IntervalThis.Hertz / 100)).ToString
                         Dim strMode As String
