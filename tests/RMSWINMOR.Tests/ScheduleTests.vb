@@ -95,19 +95,25 @@ End Class
 
 Public Class ReportTests
 
-    <Fact>
-    Public Sub TheSchedulesChannelsAreReportedAndRemoved()
+    ''' <summary>Sets the schedule to these intervals, the rest empty, and listens on the reports port.</summary>
+    Private Shared Function ListenForReports(ParamArray objIntervals() As Scheduler.Interval) As UdpClient
         NewProgramFolder()
-        Scheduler.Intervals(1) = New Scheduler.Interval With {.Hertz = 14103500, .Mode = "1600", .StartHour = 0, .StopHour = 12}
-        Scheduler.Intervals(2) = New Scheduler.Interval With {.Hertz = 14103520, .Mode = "1600", .StartHour = 12, .StopHour = 23}
-        Scheduler.Intervals(3) = New Scheduler.Interval With {.Hertz = 7103500, .Mode = "500", .StartHour = 0, .StopHour = 6}
-        For i As Integer = 4 To 6
-            Scheduler.Intervals(i) = New Scheduler.Interval With {.Mode = "1600"}
+        For i As Integer = 1 To 6
+            Scheduler.Intervals(i) = If(i <= objIntervals.Length, objIntervals(i - 1), New Scheduler.Interval With {.Mode = "1600"})
         Next
         objWINMOR = New WINMOR()
+        Dim objListener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 8778))
+        objListener.Client.ReceiveTimeout = 40000
+        Return objListener
+    End Function
+
+    <Fact>
+    Public Sub TheSchedulesChannelsAreReportedAndRemoved()
         Dim lstDatagrams As New List(Of String)
-        Using objListener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 8778))
-            objListener.Client.ReceiveTimeout = 40000
+        Using objListener As UdpClient = ListenForReports(
+                New Scheduler.Interval With {.Hertz = 14103500, .Mode = "1600", .StartHour = 0, .StopHour = 12},
+                New Scheduler.Interval With {.Hertz = 14103520, .Mode = "1600", .StartHour = 12, .StopHour = 23},
+                New Scheduler.Interval With {.Hertz = 7103500, .Mode = "500", .StartHour = 0, .StopHour = 6})
             Dim objReport As New ChannelsReport
             Do
                 lstDatagrams.Add(Latin1(objListener.Receive(Nothing)))
@@ -124,15 +130,8 @@ Public Class ReportTests
 
     <Fact>
     Public Sub RemovingTheChannelsStopsAReportUnderWay()
-        NewProgramFolder()
-        Scheduler.Intervals(1) = New Scheduler.Interval With {.Hertz = 14103500, .Mode = "1600", .StartHour = 0, .StopHour = 12}
-        For i As Integer = 2 To 6
-            Scheduler.Intervals(i) = New Scheduler.Interval With {.Mode = "1600"}
-        Next
-        objWINMOR = New WINMOR()
         Dim lstDatagrams As New List(Of String)
-        Using objListener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 8778))
-            objListener.Client.ReceiveTimeout = 40000
+        Using objListener As UdpClient = ListenForReports(New Scheduler.Interval With {.Hertz = 14103500, .Mode = "1600", .StartHour = 0, .StopHour = 12})
             Dim objReport As New ChannelsReport
             Assert.StartsWith("02", Latin1(objListener.Receive(Nothing)))
             objReport.RemoveChannels()
